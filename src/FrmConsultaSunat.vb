@@ -64,8 +64,10 @@ Public Class FrmConsultaSunat
     End Function
 
     ''' <summary>
-    ''' Opcion picks the frame. For the main frame, Getbutton True clicks the history button, Footer
-    ''' 0 parses the taxpayer, and Histcond waits for and parses the history.
+    ''' Opcion picks the frame. For the left frame, Getbutton False writes the RUC into "search1" and
+    ''' True clicks the submit button of the form that holds it, which brings the result into the main
+    ''' frame. For the main frame, Getbutton True clicks the history button, Footer 0 parses the
+    ''' taxpayer, and Histcond waits for and parses the history.
     ''' </summary>
     Public Sub CargaFrame(ByVal Opcion As sisEnum.Frame, Optional ByVal Getbutton As Boolean = False, Optional ByVal Footer As sisEnum.BtnFooter = 0)
 
@@ -81,6 +83,18 @@ Public Class FrmConsultaSunat
                 If hw.Name = "leftFrame" And Opcion = sisEnum.Frame.Left Then
                     If Not Getbutton Then
                         hw.Document.GetElementById("search1").InnerText = sisVariable.GRuc
+                    Else
+                        For Each htmlForm As System.Windows.Forms.HtmlElement In hw.Document.Forms
+                            Dim inputs As System.Windows.Forms.HtmlElementCollection = htmlForm.GetElementsByTagName("input")
+                            If inputs.Cast(Of System.Windows.Forms.HtmlElement).Any(Function(x) x.Id = "search1") Then
+                                For Each itemElement As System.Windows.Forms.HtmlElement In inputs
+                                    If itemElement.GetAttribute("type") = "submit" Then
+                                        itemElement.InvokeMember("click")
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                        Next
                     End If
                 ElseIf hw.Name = "mainFrame" And Opcion = sisEnum.Frame.Main Then
                     If Not Getbutton Then

@@ -54,9 +54,8 @@ Public Class PersonDAL
                     ' The command is reused, so parameters are cleared before each new statement
                     ' or they would pile up on the next one.
                     cmd.Parameters.Clear()
-                    cmd.CommandText = "select @cod codigo;"
-                    ' This reads back @cod, which holds the code found by RUC or 0 when none was
-                    ' found.
+                    cmd.CommandText = "select if(@cod = 0, last_insert_id(), @cod) codigo;"
+                    ' This reads back the code found by RUC, or the one just given to a new row.
                     objDato.code = Convert.ToInt32(cmd.ExecuteScalar)
                     ' An empty list leaves the stored history untouched; a non-empty one replaces
                     ' all of it.
