@@ -54,8 +54,11 @@ Public Class PersonDAL
                     ' The command is reused, so parameters are cleared before each new statement
                     ' or they would pile up on the next one.
                     cmd.Parameters.Clear()
-                    cmd.CommandText = "select if(@cod = 0, last_insert_id(), @cod) codigo;"
-                    ' This reads back the code found by RUC, or the one just given to a new row.
+                    ' A new row took its code from the auto-increment key: @cod takes it too.
+                    cmd.CommandText = "set @cod = if(@cod = 0, last_insert_id(), @cod);"
+                    cmd.ExecuteNonQuery()
+                    cmd.CommandText = "select @cod codigo;"
+                    ' This reads back @cod, the code found by RUC or the one given to the new row.
                     objDato.code = Convert.ToInt32(cmd.ExecuteScalar)
                     ' An empty list leaves the stored history untouched; a non-empty one replaces
                     ' all of it.

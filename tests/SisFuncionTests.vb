@@ -1,3 +1,5 @@
+Imports System.IO
+
 Public Class SisFuncionTests
 
     <Theory>
@@ -24,6 +26,31 @@ Public Class SisFuncionTests
     <Fact>
     Public Sub SetHistoryCondition_NoEntry_ReturnsNothing()
         Assert.Null(sisFuncion.SetHistoryCondition(New Person, "<body><table><tr><td>Fecha Hasta</td></tr></table>" & vbLf & "Dirección del Domicilio Fiscal</body>"))
+    End Sub
+
+    <Theory>
+    <InlineData(Keys.NumPad5, False)>
+    <InlineData(Keys.D5, True)>
+    Public Sub NumberOnly_LetsOnlyKeypadDigitsThrough(key As Keys, suppressed As Boolean)
+        Dim e As New KeyEventArgs(key)
+        sisFuncion.NumberOnly(Nothing, e)
+        Assert.Equal(suppressed, e.SuppressKeyPress)
+    End Sub
+
+    <Theory>
+    <InlineData("a", True)>
+    <InlineData("Á", False)>
+    Public Sub EsLetra_CountsOnlyAsciiLetters(letra As String, expected As Boolean)
+        Assert.Equal(expected, sisFuncion.EsLetra(letra))
+    End Sub
+
+    <Fact>
+    Public Sub CerrarProcesos_WaitsForTheProcessesOfThatName()
+        Dim exe As String = Path.Combine(Path.GetTempPath(), "cerrarprueba")
+        IO.File.Copy("/bin/sleep", exe, True)
+        Dim p As Process = Process.Start(exe, "2")
+        sisFuncion.CerrarProcesos("cerrarprueba")
+        Assert.True(p.HasExited)
     End Sub
 
 End Class
