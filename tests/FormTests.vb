@@ -29,10 +29,18 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Consulta_ThenHistorial_BringTheResultAndTheHistoryIntoMainFrame()
+    Public Sub Consulta_BringsTheResultOfTheRucIntoMainFrame()
         Using form As New FrmConsultaSunat
             form.CargaFrame(sisEnum.Frame.Left, True)
             WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("20100000001 - EMPRESA DEMO S.A.C."))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Historial_BringsTheHistoryOfTheResultIntoMainFrame()
+        Using form As New FrmConsultaSunat
+            form.CargaFrame(sisEnum.Frame.Left, True)
+            WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("Información Histórica"))
             form.CargaFrame(sisEnum.Frame.Main, True)
             WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("Fecha Hasta"))
         End Using
@@ -47,7 +55,7 @@ Public Class FormTests
             root = Path.GetDirectoryName(root)
         Loop
         Dim p As Process = Process.Start(New ProcessStartInfo("bash", Path.Combine(root, "scripts", "start.sh")) With {.UseShellExecute = False})
-        Xdotool("search --sync --name ""Consulta Sunat""")
+        Xdotool("search --sync --onlyvisible --name ""Consulta Sunat""")
         Thread.Sleep(4000)
         Return p
     End Function
