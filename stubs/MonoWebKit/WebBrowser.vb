@@ -137,9 +137,11 @@ Public Class Engine
     End Sub
 
     ''' <summary>
-    ''' A window has its page (and frames): show all frames again; the top page is then complete.
+    ''' A window has its page (and frames). A frame shows itself in its own panel; the top page lays
+    ''' out its frames' panels and is then complete.
     ''' </summary>
     Friend Sub Loaded(ByVal win As Window)
+        If win IsNot TopWindow Then Return
         Host.SuspendLayout()
         Host.Controls.Clear()
         Dim views As New List(Of Window)
@@ -153,10 +155,8 @@ Public Class Engine
             Host.Controls.Add(views(i).View)
         Next
         Host.ResumeLayout()
-        If win Is TopWindow Then
-            RaiseEvent LoadCommited(Me, New LoadCommitedEventArgs(win.Url))
-            RaiseEvent LoadFinished(Me, New LoadFinishedEventArgs(win.Url))
-        End If
+        RaiseEvent LoadCommited(Me, New LoadCommitedEventArgs(win.Url))
+        RaiseEvent LoadFinished(Me, New LoadFinishedEventArgs(win.Url))
     End Sub
 
     Friend Function FindFrame(ByVal name As String) As Window
