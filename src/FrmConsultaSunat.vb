@@ -73,7 +73,7 @@ Public Class FrmConsultaSunat
 
         Dim htmlw_Main As HtmlWindow = Me.wbSunat.Document.Window
         Dim strHTMLText As String = ""
-        Dim strHTMLTextOLD As Integer = 0
+        Dim strHTMLTextOLD As String = ""
         Dim c As Integer
 
         c = 1
@@ -103,17 +103,20 @@ Public Class FrmConsultaSunat
                                 strHTMLText = hw.Document.Body.OuterHtml
                                 form_datPersona = sisFuncion.SetPerson(strHTMLText)
                             Case sisEnum.BtnFooter.Histcond
-                                ' The first pass records the starting page length. The loop ends
-                                ' only when the page is shorter than that and contains "Dirección
-                                ' del Domicilio Fiscal".
+                                ' The first pass records the starting page. The loop ends when the
+                                ' page has changed and contains "Dirección del Domicilio Fiscal",
+                                ' or, after 30 seconds, once it has changed; a page still unchanged
+                                ' then throws a TimeoutException.
+                                Dim limite As Date = Date.Now.AddSeconds(30)
                                 Do
                                     strHTMLText = hw.Document.Body.OuterHtml
                                     If c = 1 Then
-                                        strHTMLTextOLD = strHTMLText.Length
+                                        strHTMLTextOLD = strHTMLText
                                     End If
                                     c = c + 1
                                     System.Windows.Forms.Application.DoEvents()
-                                Loop While strHTMLText.Length >= strHTMLTextOLD Or strHTMLText.Contains("Dirección del Domicilio Fiscal") = False
+                                    If Date.Now > limite And strHTMLText = strHTMLTextOLD Then Throw New TimeoutException()
+                                Loop While strHTMLText = strHTMLTextOLD Or (strHTMLText.Contains("Dirección del Domicilio Fiscal") = False And Date.Now <= limite)
                                 strHTMLText = strHTMLText
                                 form_datPersona.LstCondition = sisFuncion.SetHistoryCondition(form_datPersona, strHTMLText)
                         End Select

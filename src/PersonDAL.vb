@@ -117,7 +117,7 @@ Public Class PersonDAL
             cmd.CommandText = "select codigo, nrodoc from clipro where clipro.cia=" & sisVariable.Gcia & " and clipro.nrodoc=?;"
             AddText(cmd, objDato.Ruc)
             Using dr As OdbcDataReader = BaseDatos.GetDataReader(cmd)
-                If dr.HasRows Then
+                If dr.Read() Then
                     result = Get_Person_FromReader(dr)
                 Else
                     result = Nothing

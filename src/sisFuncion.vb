@@ -96,8 +96,8 @@ Public Class sisFuncion
             End If
         Next
 
-        ' A single piece left means the page holds no record, and Nothing is returned.
-        If lstDato.Count = 1 Then Return Nothing
+        ' One piece or none left means the page holds no record, and Nothing is returned.
+        If lstDato.Count <= 1 Then Return Nothing
 
         With xdato
             ' The RUC is the first 11 characters of the second piece; a shorter piece throws.
@@ -153,7 +153,7 @@ Public Class sisFuncion
             End If
         Next
 
-        If lstDato.Count = 1 Then Return Nothing
+        If lstDato.Count <= 1 Then Return Nothing
 
         ' If the header is absent, IndexOf gives -1 and the scan starts at index 0.
         pos = lstDato.IndexOf("Fecha Hasta")
@@ -195,14 +195,16 @@ Public Class sisFuncion
     End Function
 
     ''' <summary>
-    ''' True when the upper-cased piece starts with any entry of StrNoAdmitidos. Matching is by
-    ''' prefix, so any data text beginning with an entry is dropped too.
+    ''' True when the upper-cased piece starts with any entry of StrNoAdmitidos. An entry that
+    ''' starts with a letter is a tag name and matches only where no letter follows it, so data
+    ''' text such as "TRANSPORTES" is kept.
     ''' </summary>
     Private Shared Function ResultCadena(Cadena As String) As Boolean
         Dim res As Boolean = False
         Dim lstError() As String = sisVariable.StrNoAdmitidos.Split(",")
         For i = 0 To lstError.Length - 1
-            If Cadena.StartsWith(lstError(i).Trim) Then
+            Dim entrada As String = lstError(i).Trim
+            If Cadena.StartsWith(entrada) AndAlso Not (Char.IsLetter(entrada(0)) AndAlso Cadena.Length > entrada.Length AndAlso Char.IsLetter(Cadena(entrada.Length))) Then
                 res = True
                 Exit For
             End If
@@ -218,8 +220,8 @@ Public Class sisFuncion
     End Sub
 
     ''' <summary>
-    ''' Asks each process with this name to close its main window and waits with no timeout, so a
-    ''' process that ignores the request blocks here.
+    ''' Asks each process with this name to close its main window and waits up to 10 seconds for
+    ''' it to end, so a process that ignores the request is left running.
     ''' </summary>
     Public Shared Sub CerrarProcesos(ByVal procName As String)
         Dim lstCerrar As New List(Of String)
@@ -231,7 +233,7 @@ Public Class sisFuncion
         Try
             For Each p In procesos
                 p.CloseMainWindow()
-                p.WaitForExit()
+                p.WaitForExit(10000)
             Next
 
         Catch enr As NullReferenceException

@@ -14,18 +14,25 @@ Public Class FormTests
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' The form as the program opens it with this RUC in sysRUC.dll.
+    ''' </summary>
+    Private Shared Function FormFor(ByVal ruc As String) As FrmConsultaSunat
+        Dim file As String = Path.Combine(Application.StartupPath, "sysRUC.dll")
+        Dim saved As String = IO.File.ReadAllText(file)
+        IO.File.WriteAllText(file, ruc & vbCrLf)
+        Try
+            Return New FrmConsultaSunat
+        Finally
+            IO.File.WriteAllText(file, saved)
+        End Try
+    End Function
+
     <Fact>
     Public Sub Start_WritesTheRucPaddedTo8IntoSearch1()
-        Dim file As String = Path.Combine(Application.StartupPath, "sysRUC.dll")
-        Dim ruc As String = IO.File.ReadAllText(file)
-        IO.File.WriteAllText(file, "1234567" & vbCrLf)
-        Try
-            Using form As New FrmConsultaSunat
-                Assert.Equal("01234567", Frame(form, "leftFrame").GetElementById("search1").GetAttribute("value"))
-            End Using
-        Finally
-            IO.File.WriteAllText(file, ruc)
-        End Try
+        Using form As FrmConsultaSunat = FormFor("1234567")
+            Assert.Equal("01234567", Frame(form, "leftFrame").GetElementById("search1").GetAttribute("value"))
+        End Using
     End Sub
 
     <Fact>
@@ -43,6 +50,27 @@ Public Class FormTests
             WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("Información Histórica"))
             form.CargaFrame(sisEnum.Frame.Main, True)
             WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("Fecha Hasta"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Grabar's steps up to the save, which ends the program: a history page longer than the result
+    ''' is waited for and read; with no result, and so no history button, it gives up after 30 seconds.
+    ''' </summary>
+    <Fact>
+    Public Sub Grabar_WaitsForTheHistoryPageWhateverItsLengthButNotForever()
+        Using form As FrmConsultaSunat = FormFor("20300000003")
+            form.CargaFrame(sisEnum.Frame.Left, True)
+            WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("Información Histórica"))
+            form.CargaFrame(sisEnum.Frame.Main, False)
+            form.CargaFrame(sisEnum.Frame.Main, True)
+            form.CargaFrame(sisEnum.Frame.Main, False, sisEnum.BtnFooter.Histcond)
+            Assert.Contains("31/12/2016", Frame(form, "mainFrame").Body.OuterHtml)
+        End Using
+        Using form As FrmConsultaSunat = FormFor("20000000000")
+            form.CargaFrame(sisEnum.Frame.Left, True)
+            WaitFor(Function() Frame(form, "mainFrame").Body.OuterHtml.Contains("no existe"))
+            Assert.Throws(Of TimeoutException)(Sub() form.Grabar())
         End Using
     End Sub
 

@@ -5,7 +5,7 @@ Public Class SisFuncionTests
     <Theory>
     <InlineData("20100000001", "EMPRESA DEMO S.A.C.", "DEMO", "ACTIVO", "HABIDO", "AV. LOS PINOS 123 - LIMA", "01-4445555")>
     <InlineData("10456789012", "PEREZ GOMEZ JUAN CARLOS", "", "ACTIVO", "HABIDO", "JR. AMAZONAS 456 - CUSCO", "084-223344")>
-    <InlineData("20200000002", "COMERCIAL ANDINA S.A.", "ANDINA", "BAJA DE OFICIO", "NO HABIDO", "CAL. LOS OLIVOS 789 - AREQUIPA", "-")>
+    <InlineData("20200000002", "COMERCIAL ANDINA S.A.", "TRANSPORTES ANDINA", "BAJA DE OFICIO", "NO HABIDO", "CAL. LOS OLIVOS 789 - AREQUIPA", "-")>
     Public Sub SetPerson_ReadsEachFieldAtItsPlaceForTheKindOfRucAndState(ruc As String, name As String, comertialName As String, state As String, condition As String, direction As String, fono As String)
         Dim p As Person = sisFuncion.SetPerson(Site.Body("consPorRuc", ruc))
         Assert.Equal({ruc, name, comertialName, state, condition, direction, fono}, {p.Ruc, p.Name, p.ComertialName, p.State, p.Condition, p.Direction, p.Fono})
@@ -14,6 +14,7 @@ Public Class SisFuncionTests
     <Fact>
     Public Sub SetPerson_PageWithNoRecord_ReturnsNothing()
         Assert.Null(sisFuncion.SetPerson(Site.Body("consPorRuc", "20000000000")))
+        Assert.Null(sisFuncion.SetPerson("<body></body>"))
     End Sub
 
     <Fact>
@@ -26,6 +27,7 @@ Public Class SisFuncionTests
     <Fact>
     Public Sub SetHistoryCondition_NoEntry_ReturnsNothing()
         Assert.Null(sisFuncion.SetHistoryCondition(New Person, "<body><table><tr><td>Fecha Hasta</td></tr></table>" & vbLf & "Dirección del Domicilio Fiscal</body>"))
+        Assert.Null(sisFuncion.SetHistoryCondition(New Person, "<body></body>"))
     End Sub
 
     <Theory>
@@ -45,12 +47,24 @@ Public Class SisFuncionTests
     End Sub
 
     <Fact>
-    Public Sub CerrarProcesos_WaitsForTheProcessesOfThatName()
-        Dim exe As String = Path.Combine(Path.GetTempPath(), "cerrarprueba")
-        IO.File.Copy("/bin/sleep", exe, True)
-        Dim p As Process = Process.Start(exe, "2")
+    Public Sub CerrarProcesos_WaitsForTheProcessesOfThatNameButNotForeverForOneThatStaysOpen()
+        Dim start = Function(name As String, program As String, args As String)
+                        Dim exe As String = Path.Combine(Path.GetTempPath(), name)
+                        IO.File.Copy(program, exe, True)
+                        Return Process.Start(exe, args)
+                    End Function
+        Dim p As Process = start("cerrarprueba", "/bin/sleep", "2")
         sisFuncion.CerrarProcesos("cerrarprueba")
         Assert.True(p.HasExited)
+
+        Dim stays As Process = start("cerrarignora", "/bin/bash", "-c ""trap '' TERM; while :; do sleep 1; done""")
+        Try
+            Threading.Thread.Sleep(1000)
+            Assert.True(Threading.Tasks.Task.Run(Sub() sisFuncion.CerrarProcesos("cerrarignora")).Wait(30000))
+            Assert.False(stays.HasExited)
+        Finally
+            stays.Kill()
+        End Try
     End Sub
 
 End Class
