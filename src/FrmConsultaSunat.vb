@@ -37,11 +37,11 @@ Public Class FrmConsultaSunat
     End Sub
 
     Public Sub setDefault()
-        Me.wbSunat.Navigate("http://e-consultaruc.sunat.gob.pe/cl-ti-itmrconsruc/jcrS00Alias")
+        Me.wbSunat.Navigate(sisConstante.UrlSunat)
         Me.wbSunat.ScriptErrorsSuppressed = True
         ' Strip the CR/LF pair and left-pad to 8 digits, so "1234567" becomes "01234567". Longer
         ' values are left as they are.
-        sisVariable.GRuc = sisFuncion.SetRUC().Replace(Convert.ToString(Convert.ToChar(13)) & Convert.ToString(Convert.ToChar(10)), "")
+        sisVariable.GRuc = sisFuncion.SetRUC().Replace(vbCrLf, "")
         sisVariable.GRuc = sisVariable.GRuc.PadLeft(8, "0"c)
         sisVariable.Gcia = CInt(sisFuncion.SetCia())
 
@@ -154,7 +154,7 @@ Public Class FrmConsultaSunat
                                                                 .ComertialName = form_datPersona.ComertialName.Trim,
                                                                 .Direction = form_datPersona.Direction.Trim,
                                                                 .Fono = form_datPersona.Fono.Trim,
-                                                                .RegTip = CInt(sisFuncion.setTipoRegistro().Replace(Convert.ToString(Convert.ToChar(13)) & Convert.ToString(Convert.ToChar(10)), "").Trim),
+                                                                .RegTip = CInt(sisFuncion.setTipoRegistro().Replace(vbCrLf, "").Trim),
                                                                 .LstCondition = form_datPersona.LstCondition,
                                                                 .Condition = form_datPersona.Condition.Trim,
                                                                 .State = form_datPersona.State.Trim})

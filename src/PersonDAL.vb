@@ -32,8 +32,8 @@ Public Class PersonDAL
                     Sql = "insert into clipro " & _
                             "(cia,tipdoc,codgru,codigo,nrodoc,razsoc,direcc, tipreg" & _
                             " ,codpai,razcom,telefo,fecconsul,estsunat,condsunat) values "
-                    Sql = Sql & " (" & sisVariable.Gcia & "," & 1 & ",10,@cod,?,?,?," _
-                                     & objDato.RegTip & "," & 1 & ",?,?,now(),?,?)" _
+                    Sql = Sql & " (" & sisVariable.Gcia & "," & sisEnum.TipDoc.RUC & ",10,@cod,?,?,?," _
+                                     & objDato.RegTip & "," & sisConstante.GPeru & ",?,?,now(),?,?)" _
                             & " on duplicate key update " & _
                           " direcc=?,telefo=?,fecconsul=now(),estsunat=?,condsunat=?;"
                     cmd.CommandText = Sql
