@@ -54,12 +54,11 @@ Public Class FrmConsultaSunat
     End Sub
 
     Public Function Validar() As Boolean
-        Dim blnReturn As Boolean = True
         If wbSunat.ReadyState <> WebBrowserReadyState.Complete Then
             System.Windows.Forms.MessageBox.Show("Espera que carge la consulta web", "Sistema", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return False
         End If
-        Return blnReturn
+        Return True
 
     End Function
 
@@ -117,7 +116,6 @@ Public Class FrmConsultaSunat
                                     System.Windows.Forms.Application.DoEvents()
                                     If Date.Now > limite And strHTMLText = strHTMLTextOLD Then Throw New TimeoutException()
                                 Loop While strHTMLText = strHTMLTextOLD Or (strHTMLText.Contains("Dirección del Domicilio Fiscal") = False And Date.Now <= limite)
-                                strHTMLText = strHTMLText
                                 form_datPersona.LstCondition = sisFuncion.SetHistoryCondition(form_datPersona, strHTMLText)
                         End Select
                     Else
@@ -145,7 +143,7 @@ Public Class FrmConsultaSunat
 
         Try
             Dim objPerson As BL_Persona = New BL_Persona
-            Dim objDato As DatoRetorno = New DatoRetorno
+            Dim objDato As DatoRetorno
             ' RegTip has its CR/LF removed before CInt. Non-numeric text throws and lands in the
             ' Catch.
             objDato = objPerson.Insert_Persona(New Person With {.code = 0,

@@ -4,8 +4,7 @@ Public Class PersonDAL
     Public Function Insert_Person(objDato As Person) As Boolean Implements I_Person.Insert_Person
         Dim Response As Boolean
         Dim Sql As String = ""
-        Dim p As New Person
-        Dim cod As Integer = 0
+        Dim p As Person
         Using cmd As New OdbcCommand
             Using cnx As OdbcConnection = BaseDatos.GetConnection
                 Try
@@ -129,10 +128,6 @@ Public Class PersonDAL
 
     Private Function Get_Person_FromReader(ByVal dr As IDataReader) As Person
         Dim p As New Person
-        Dim i As Integer
-        Dim values(0 To dr.FieldCount - 1) As Object
-        i = dr.FieldCount - 1
-        dr.GetValues(values)
         p.code = Convert.ToInt32(dr.Item(0))
         ' A NULL nrodoc becomes an empty string.
         p.Ruc = Convert.ToString(IIf(dr.Item(1) Is DBNull.Value, "", dr.Item(1)))

@@ -83,9 +83,7 @@ Public Class sisFuncion
 
         Dim xdato As New Person
 
-        Dim Cadena As String
-        Cadena = OutHmtl
-        Dim ArrCadena() As String = Cadena.Split("<", ">", vbLf, vbCr)
+        Dim ArrCadena() As String = OutHmtl.Split("<", ">", vbLf, vbCr)
         Dim lstDato As New List(Of String)
 
         For i = 0 To ArrCadena.Length - 1
@@ -139,10 +137,8 @@ Public Class sisFuncion
         Dim pos As Integer
         Dim LstCond As New List(Of PerHistorycondition)
         Dim xdato As New PerHistorycondition
-        Dim Cadena As String
         Dim CadHis As String = ""
-        Cadena = OutHmtl
-        Dim ArrCadena() As String = Cadena.Split("<", ">", vbLf, vbCr)
+        Dim ArrCadena() As String = OutHmtl.Split("<", ">", vbLf, vbCr)
         Dim lstDato As New List(Of String)
 
         For i = 0 To ArrCadena.Length - 1
@@ -162,7 +158,7 @@ Public Class sisFuncion
             ' Keeps only pieces that start with an ASCII letter, parse as a date, or are a lone
             ' "-", joined with commas.
             If EsLetra(lstDato.Item(i).Substring(0, 1)) Or IsDate(lstDato.Item(i)) Or lstDato.Item(i) = "-" Then
-                CadHis &= lstDato.Item(i).ToString.Trim & ","
+                CadHis &= lstDato.Item(i).Trim & ","
             End If
             If lstDato.Item(i).Contains("Dirección del Domicilio Fiscal") Then
                 Exit For
@@ -224,7 +220,6 @@ Public Class sisFuncion
     ''' it to end, so a process that ignores the request is left running.
     ''' </summary>
     Public Shared Sub CerrarProcesos(ByVal procName As String)
-        Dim lstCerrar As New List(Of String)
         Dim p As System.Diagnostics.Process
         Dim procesos() As System.Diagnostics.Process
         procesos = System.Diagnostics.Process.GetProcessesByName(procName)
