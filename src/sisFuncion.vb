@@ -88,7 +88,7 @@ Public Class sisFuncion
 
         For i = 0 To ArrCadena.Length - 1
             If Not String.IsNullOrEmpty(ArrCadena(i).Trim) Then
-                If Not ResultCadena(ArrCadena(i).ToUpper.Trim) Then
+                If Not EsNoAdmitido(ArrCadena(i).ToUpper.Trim) Then
                     lstDato.Add(ArrCadena(i).Trim)
                 End If
             End If
@@ -143,7 +143,7 @@ Public Class sisFuncion
 
         For i = 0 To ArrCadena.Length - 1
             If Not String.IsNullOrEmpty(ArrCadena(i).Trim) Then
-                If Not ResultCadena(ArrCadena(i).ToUpper.Trim) Then
+                If Not EsNoAdmitido(ArrCadena(i).ToUpper.Trim) Then
                     lstDato.Add(ArrCadena(i).Trim)
                 End If
             End If
@@ -195,7 +195,7 @@ Public Class sisFuncion
     ''' starts with a letter is a tag name and matches only where no letter follows it, so data
     ''' text such as "TRANSPORTES" is kept.
     ''' </summary>
-    Private Shared Function ResultCadena(Cadena As String) As Boolean
+    Private Shared Function EsNoAdmitido(Cadena As String) As Boolean
         Dim res As Boolean = False
         Dim lstError() As String = sisVariable.StrNoAdmitidos.Split(",")
         For i = 0 To lstError.Length - 1
